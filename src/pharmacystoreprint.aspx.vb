@@ -306,7 +306,7 @@ Public Class PharmacyStore_PharmacyStorePrint
             'Hospital Information
 
 
-            genFunc.HospitalInformation(PdfContent, "")
+            HospitalInformationIncReport(PdfContent, "")
 
 
             ' When both flags are zero no report is built and no PDF is produced, so the response
