@@ -22,7 +22,7 @@ build() {
 start_database() {
     local version
     version=$(ls /etc/postgresql | sort -n | tail -1)
-    pg_ctlcluster "$version" main start 2>/dev/null || pg_ctlcluster "$version" main status >/dev/null
+    pg_ctlcluster "$version" main start >/dev/null 2>&1 || pg_ctlcluster "$version" main status >/dev/null
     if ! runuser -u postgres -- psql -tAc "SELECT 1 FROM pg_database WHERE datname = 'pharmacystore'" | grep -q 1; then
         runuser -u postgres -- psql -qc "CREATE ROLE pharmacystore LOGIN PASSWORD 'pharmacystore'"
         runuser -u postgres -- psql -qc "CREATE DATABASE pharmacystore OWNER pharmacystore"
