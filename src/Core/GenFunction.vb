@@ -9,14 +9,13 @@ Namespace Cylaza.Mediware.CAS.Core
         End Sub
 
         ''' <summary>
-        ''' Reads the print tables that a template defines inside HTML comments, one
-        ''' &lt;PrintTable&gt; element each, named by its marker without the brackets:
-        ''' &lt;!--&lt;PrintTable Name="Item List" TableStyle="..."&gt;&lt;Field Id="Sl#" Title="Sl#"
-        ''' Visible="true" HeaderStyle="..." ItemStyle="..." /&gt;&lt;/PrintTable&gt;--&gt;
+        ''' Reads the print tables that a template defines, each a PrintTable element with its Field
+        ''' elements inside an HTML comment, named by its marker without the brackets (see the
+        ''' templates in PharmacyStore/html).
         ''' </summary>
         Public Function GetPrintTable(ByVal html As String) As PrintTableList
             Dim tables As New PrintTableList
-            For Each definition As Text.RegularExpressions.Match In Text.RegularExpressions.Regex.Matches(html, "<!--\s*(<PrintTable\b.*?</PrintTable>)\s*-->", Text.RegularExpressions.RegexOptions.Singleline)
+            For Each definition As Match In Regex.Matches(html, "<!--\s*(<PrintTable\b.*?</PrintTable>)\s*-->", RegexOptions.Singleline)
                 Dim element As XElement = XElement.Parse(definition.Groups(1).Value)
                 Dim table As New PrintTable With {.Name = element.@Name, .TableStyle = element.@TableStyle,
                     .HeaderRowStyle = element.@HeaderRowStyle, .HeaderDefaultCellStyle = element.@HeaderDefaultCellStyle,
