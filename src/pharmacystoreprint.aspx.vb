@@ -103,9 +103,9 @@ Public Class PharmacyStore_PharmacyStorePrint
             Dim dtInventorySetting As DataTable
             Dim objDomain As New PharmacyStoreBLL
             dtInventorySetting = objDomain.GetInventorySettingsForHospital()
-            ' dec stays at 2 unless HON_DECIMAL is non-null and greater than zero. Reading Rows(0)
-            ' requires the settings table to hold at least one row.
-            If Not IsDBNull(dtInventorySetting.Rows(0)("HON_DECIMAL")) Then
+            ' dec stays at 2 unless the settings table has a row whose HON_DECIMAL is non-null and
+            ' greater than zero.
+            If dtInventorySetting.Rows.Count > 0 AndAlso Not IsDBNull(dtInventorySetting.Rows(0)("HON_DECIMAL")) Then
                 If Val(dtInventorySetting.Rows(0)("HON_DECIMAL")) > 0 Then
                     dec = dtInventorySetting.Rows(0)("HON_DECIMAL")
                 End If
@@ -173,7 +173,7 @@ Public Class PharmacyStore_PharmacyStorePrint
                                 Case "UOM"
                                     stbl.AppendLine("<td style='" & col.ItemStyle & itemTable.ItemDefaultCellStyle & "'>" & drow("UNC_ALIAS").ToString() & "</td>")
                                 Case "Qty"
-                                    stbl.AppendLine("<td style='" & col.ItemStyle & itemTable.ItemDefaultCellStyle & "'>" & Convert.ToInt32(drow("INN_QTY")) & "</td>")
+                                    stbl.AppendLine("<td style='" & col.ItemStyle & itemTable.ItemDefaultCellStyle & "'>" & qty & "</td>")
                                 Case "Unit Price"
 
                                     stbl.AppendLine("<td style='" & col.ItemStyle & itemTable.ItemDefaultCellStyle & "'>" & FormatNumber(IIf(IsDBNull(drow("ITN_LPRATE")), 0, drow("ITN_LPRATE")), dec) & "</td>")
@@ -483,6 +483,8 @@ Public Class PharmacyStore_PharmacyStorePrint
 
                         If Not File.Exists(LogFilePath) Then
                             fs = File.Create(LogFilePath)
+                        Else
+                            fs = File.Open(LogFilePath, FileMode.Append)
                         End If
                         Dim FwLog As StreamWriter = New StreamWriter(fs)
                         FwLog.Write(pdfContent)
@@ -646,14 +648,16 @@ Public Class PharmacyStore_PharmacyStorePrint
                         dtInventorySetting = objpharmacystoreBll.GetInventorySettingsForHospital()
                         If dtInventorySetting.Rows.Count > 0 Then
                             ' dec sets the decimal places for MRP and rate, and qtyDec
-                            ' (HON_DECIMAL) sets them for pack values, amounts and both totals.
-                            dec = dtInventorySetting.Rows(0)("HON_INVENTORYDECIMAL")
+                            ' (HON_DECIMAL) sets them for pack values, amounts and both totals. A
+                            ' null setting gives 0.
+                            dec = IIf(IsDBNull(dtInventorySetting.Rows(0)("HON_INVENTORYDECIMAL")), 0, dtInventorySetting.Rows(0)("HON_INVENTORYDECIMAL"))
+                            qtyDec = IIf(IsDBNull(dtInventorySetting.Rows(0)("HON_DECIMAL")), 0, dtInventorySetting.Rows(0)("HON_DECIMAL"))
 
                         End If
-                        qtyDec = dtInventorySetting.Rows(0)("HON_DECIMAL")
 
-                        ' A PSC_SIAMT of "M" shows MRP with its unit or pack figure, and any other
-                        ' value shows ITN_RATE alone.
+                        ' A PSC_SIAMT of "M" shows MRP with its unit or pack figure, any other
+                        ' value shows ITN_RATE alone, and a null shows nothing.
+                        drString = ""
                         If Not IsDBNull(drow("PSC_SIAMT")) Then
                             If drow("PSC_SIAMT") = "M" Then
                                 ' MRP type N shows "mrp/1", B shows "mrp/mrp×pack" and any other

@@ -37,6 +37,13 @@ Public Class StoreReturnDirectTests
     End Sub
 
     <Fact>
+    Public Sub UnsetDecimalSettingsShowTheLinesWithoutDecimals()
+        Sql("UPDATE HOSPITAL SET HON_DECIMAL = NULL, HON_INVENTORYDECIMAL = NULL")
+        Sql("INSERT INTO STORERETURNDETAIL VALUES (@p1, @p0, @p0 || '1', 'B001', '2027-05-31', 10, 10, 8, 5, 50)", Id, Store)
+        Assert.Contains("1 TAB Paracetamol 500 B001 31/05/2027 5 10/1 50 Total:5 50", GetVoucher(Id))
+    End Sub
+
+    <Fact>
     Public Sub UnknownReturnShowsTheNoReportMessage()
         Assert.Contains("No Store Return Direct Report !", GetVoucher("none" & Id))
     End Sub
