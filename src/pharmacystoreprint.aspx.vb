@@ -23,7 +23,6 @@ Public Class PharmacyStore_PharmacyStorePrint
     Protected WithEvents PrintAreaDiv As System.Web.UI.HtmlControls.HtmlGenericControl
     Protected WithEvents frmPrintPreview As System.Web.UI.HtmlControls.HtmlForm
 
-    Private objGenFun As New GenFunction
 
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
         ' The Page query value selects the report. Any other value, or none, renders the page with
@@ -60,10 +59,8 @@ Public Class PharmacyStore_PharmacyStorePrint
                               ByVal remarks As String,
                               ByVal datelbl As String, ByVal type As String)
 
-        Dim dtBillData As New DataTable
 
         Dim stbl As New StringBuilder
-        Dim html As String = ""
         Dim genFunc As New GenFunction
 
         Dim dec As Integer = 2
@@ -72,7 +69,6 @@ Public Class PharmacyStore_PharmacyStorePrint
         Dim value As Double = 0.0
         Try
             Dim pdfContent As String = ""
-            Dim privatedocurl As String = ""
             Dim outputdir As String = Server.MapPath("~") + "/PharmacyStore/html/"
 
             Dim fil As System.IO.FileInfo
@@ -272,7 +268,6 @@ Public Class PharmacyStore_PharmacyStorePrint
     ''' report, the maximum report or both, and items are grouped by category.
     ''' </summary>
     Sub PrintReOrderLevel(ByVal stcode As String, ByVal min As Integer, ByVal max As Integer)
-        Dim hosdata As New DataTable
         Dim pdfContent As String = ""
         Dim stbl As New StringBuilder
         Dim genFunc As New GenFunction
@@ -281,13 +276,10 @@ Public Class PharmacyStore_PharmacyStorePrint
 
             Dim printTables As New PrintTableList()
             Dim itemTable As New PrintTable
-            Dim pdfCont As String = ""
-            Dim CateName As String = ""
 
             'get Existing html Content
 
             Dim ReportData As New DataTable
-            Dim page As String = ""
 
             Dim outputdir As String = Server.MapPath("~") + "/PharmacyStore/html/"
             Dim fil As New System.IO.FileInfo(outputdir & "RportReOrderLevel.htm")
@@ -299,7 +291,6 @@ Public Class PharmacyStore_PharmacyStorePrint
 
             'Prepare HTML Content
 
-            Dim HtmlContent As String = ""
 
             'Html Content Preparation
 
@@ -508,7 +499,6 @@ Public Class PharmacyStore_PharmacyStorePrint
         Dim dtClinicNameDet As New DataTable
         Dim objpharmacystoreBll As New PharmacyStoreBLL
         Dim stbl As New StringBuilder
-        Dim html As String = ""
         Dim genFunc As New GenFunction
         Dim DLNo As String = ""
         Dim remPat As String = ""
@@ -522,8 +512,6 @@ Public Class PharmacyStore_PharmacyStorePrint
 
             stbl.AppendLine("    <table width='100%' border='0' cellspacing='1' cellpadding='1' class='CommonTable'   id='tblList' >")
             Dim sln As Integer = 0
-            Dim crating As Integer = 0
-            Dim dtBillData As New DataTable
 
             Dim details As New DataTable
             Dim drString As String = ""
@@ -739,7 +727,6 @@ Public Class PharmacyStore_PharmacyStorePrint
             stbl.AppendLine("  </div>")
             stbl.AppendLine("  </div>")
             Dim html1 As String = ""
-            Dim output1 As String = ""
             ' The voucher reuses the indent template. Its [ReorderListData] marker receives the
             ' table built above.
             Dim outputdir1 As String = Server.MapPath("~") + "/PharmacyStore/html/"
@@ -768,20 +755,15 @@ Public Class PharmacyStore_PharmacyStorePrint
     ''' markers alone.
     ''' </summary>
     Private Function HospitalInformationIncReport(ByRef _FileData As String, ByVal processType As String) As Boolean
-        Dim Objds As New Cylaza.Mediware.CAS.Domain.OpConsultBLL
         Dim objHospitalDomain As New HospitalBLL
         Dim hosdata As New DataTable
-        Dim objRegDom As New Cylaza.Mediware.CAS.Core.OpConsultDto
         hosdata = objHospitalDomain.RetrieveAsDt()
 
-        Dim objPatientBLL As New PatientBLL()
-        Dim dtTinNo As New DataTable
 
         ' Reading Rows(0) requires at least one hospital row, and HospitalName is not checked for
         ' DBNull.
         _FileData = _FileData.Replace("[HospitalName]", hosdata.Rows(0)("HospitalName"))
         Dim Address As String = ""
-        Dim PhoneNPO As String = ""
 
         If Not IsDBNull(hosdata.Rows(0)("HospitalAddress1")) Then Address = hosdata.Rows(0)("HospitalAddress1")
         If Not IsDBNull(hosdata.Rows(0)("HospitalAddress2")) Then
