@@ -221,7 +221,7 @@ Public Class PharmacyStore_PharmacyStorePrint
             pdfContent = pdfContent.Replace("[PrintedDate]", Date.Now.ToString("dd/MM/yyyy hh:mm:ss tt", System.Globalization.CultureInfo.InvariantCulture))
 
 
-            Dim PaperOrientationFullHospInfo As Boolean = HospitalInformationIncReport(pdfContent, "P")
+            HospitalInformationIncReport(pdfContent, "P")
 
 
             Dim objPdfGenerator As New Cylaza.Mediware.PdfGenerator.PDFGenerator
@@ -239,7 +239,6 @@ Public Class PharmacyStore_PharmacyStorePrint
             Response.Write(objPdfGenerator.GeneratePdfDocument(True))
 
 
-            Dim xxx = objPdfGenerator.ErrorString
 
             ' On a generator error both the message and the full HTML are logged, but the response
             ' has already been written.
@@ -319,7 +318,7 @@ Public Class PharmacyStore_PharmacyStorePrint
                 Dim objPharmacyStoreBLL As New PharmacyStoreBLL
 
 
-                ReportData = objPharmacyStoreBLL.GetReorderList(stcode, IIf(min = 0, False, True), IIf(max = 0, False, True))
+                ReportData = objPharmacyStoreBLL.GetReorderList(stcode, min <> 0, max <> 0)
 
 
                 'Get Category
@@ -384,7 +383,7 @@ Public Class PharmacyStore_PharmacyStorePrint
                     ' Single quotes in the category name are doubled so that a name containing an
                     ' apostrophe does not end the string literal early in the Select filter
                     ' expression.
-                    Dim foundRows As DataRow() = ReportData.Select("MCC_DESC" & " = '" & drowcat("MCC_DESC").ToString().Replace("'", "''") & "'")
+                    Dim foundRows As DataRow() = ReportData.Select("MCC_DESC = '" & drowcat("MCC_DESC").ToString().Replace("'", "''") & "'")
 
                     stbl.AppendLine("      <tr>")
                     ' The category row spans a fixed six columns, whatever number of columns the
@@ -653,31 +652,31 @@ Public Class PharmacyStore_PharmacyStorePrint
                                 ' decimal settings at 2 give "10.00/100.00" for B and
                                 ' "10.00/10.00" otherwise.
                                 If drow("ITC_MRPTYPE") = "N" Then
-                                    drString = System.Convert.ToString(FormatNumber(System.Convert.ToDouble(System.Convert.ToDecimal(drow("ITN_MRP"))), CInt(Val(dec))))
-                                    drString = drString + "/" + "1"
+                                    drString = FormatNumber(System.Convert.ToDouble(drow("ITN_MRP")), dec)
+                                    drString = drString + "/1"
 
 
                                 ElseIf drow("ITC_MRPTYPE") = "B" Then
-                                    drString = System.Convert.ToString(FormatNumber(System.Convert.ToDouble(System.Convert.ToDecimal(drow("ITN_MRP"))), CInt(Val(dec))))
-                                    drString = drString + "/" + System.Convert.ToString(FormatNumber(System.Convert.ToDouble((System.Convert.ToDecimal(drow("ITN_MRP"))) * (System.Convert.ToDecimal(drow("ITN_PACK")))), CInt(Val(qtyDec))))
+                                    drString = FormatNumber(System.Convert.ToDouble(drow("ITN_MRP")), dec)
+                                    drString = drString + "/" + FormatNumber(System.Convert.ToDouble(System.Convert.ToDecimal(drow("ITN_MRP")) * System.Convert.ToDecimal(drow("ITN_PACK"))), qtyDec)
 
 
 
                                 Else
-                                    drString = System.Convert.ToString(FormatNumber(System.Convert.ToDouble(System.Convert.ToDecimal(drow("ITN_MRP"))), CInt(Val(dec))))
-                                    drString = drString + "/" + System.Convert.ToString(FormatNumber(System.Convert.ToDouble(System.Convert.ToDecimal(drow("ITN_PACK"))), CInt(Val(qtyDec))))
+                                    drString = FormatNumber(System.Convert.ToDouble(drow("ITN_MRP")), dec)
+                                    drString = drString + "/" + FormatNumber(System.Convert.ToDouble(drow("ITN_PACK")), qtyDec)
 
                                 End If
                             Else
 
-                                drString = System.Convert.ToString(FormatNumber(System.Convert.ToDouble(System.Convert.ToDecimal(drow("ITN_RATE"))), CInt(Val(dec))))
+                                drString = FormatNumber(System.Convert.ToDouble(drow("ITN_RATE")), dec)
                             End If
                         End If
 
 
                         stbl.AppendLine("<td align='right' >" & drow("ITN_QTY") & "</td>")
                         stbl.AppendLine("<td align='right'>" & drString & "</td>")
-                        stbl.AppendLine("<td align='right' >" & FormatNumber(System.Convert.ToDouble(System.Convert.ToDecimal(drow("ITN_TOTAMNT"))), CInt(Val(qtyDec))) & "</td>")
+                        stbl.AppendLine("<td align='right' >" & FormatNumber(System.Convert.ToDouble(drow("ITN_TOTAMNT")), qtyDec) & "</td>")
 
                         stbl.AppendLine("</tr>")
 
@@ -688,8 +687,8 @@ Public Class PharmacyStore_PharmacyStorePrint
                         qtySp = qtySp + System.Convert.ToDecimal(drow("ITN_TOTAMNT"))
                     Next
                     stbl.AppendLine("<tr>")
-                    stbl.AppendLine("<td  colspan='6' style='text-align:right'> Total:" & FormatNumber(System.Convert.ToDouble(qtyPrec), CInt(Val(qtyDec))) & "</td>")
-                    stbl.AppendLine("<td  style='text-align:right' colspan='2' > " & FormatNumber(System.Convert.ToDouble(qtySp), CInt(Val(qtyDec))) & "</td>")
+                    stbl.AppendLine("<td  colspan='6' style='text-align:right'> Total:" & FormatNumber(System.Convert.ToDouble(qtyPrec), qtyDec) & "</td>")
+                    stbl.AppendLine("<td  style='text-align:right' colspan='2' > " & FormatNumber(System.Convert.ToDouble(qtySp), qtyDec) & "</td>")
                     stbl.AppendLine("</tr>")
                 End If
                 stbl.AppendLine("<tr>")
@@ -738,7 +737,7 @@ Public Class PharmacyStore_PharmacyStorePrint
             reader1.Close()
             ' Hospital details are filled in before [Store] and the table are inserted, so markers
             ' inside the inserted table are not touched.
-            Dim PaperOrientationFullHospInfo As Boolean = HospitalInformationIncReport(html1, "P")
+            HospitalInformationIncReport(html1, "P")
             html1 = html1.Replace("[Store]", Session("CounterName"))
             html1 = html1.Replace("[ReorderListData]", stbl.ToString())
             ' The voucher is rendered into the page as HTML, not sent as a PDF.
