@@ -296,7 +296,7 @@ Public Class PharmacyStore_PharmacyStorePrint
             'Hospital Information
 
 
-            HospitalInformationIncReport(PdfContent, "")
+            HospitalInformationIncReport(pdfContent, "")
 
 
             ' When both flags are zero no report is built and no PDF is produced, so the response
@@ -306,7 +306,7 @@ Public Class PharmacyStore_PharmacyStorePrint
 
             Else
 
-                printTables = genFunc.GetPrintTable(PdfContent)
+                printTables = genFunc.GetPrintTable(pdfContent)
 
 
                 ' String.Replace is case-sensitive, so this lower-case "[item List]" must match
@@ -333,13 +333,13 @@ Public Class PharmacyStore_PharmacyStorePrint
                 ' columns test for exactly 1, it leaves those columns out.
                 If min = 1 And max = 1 Then
 
-                    PdfContent = PdfContent.Replace("[ReportHead]", "RE-ORDER LEVEL REPORT FOR " & Session("CounterName"))
+                    pdfContent = pdfContent.Replace("[ReportHead]", "RE-ORDER LEVEL REPORT FOR " & Session("CounterName"))
                 ElseIf min = 1 And max = 0 Then
 
-                    PdfContent = PdfContent.Replace("[ReportHead]", "MINIMUM RE-ORDER LEVEL REPORT FOR " & Session("CounterName"))
+                    pdfContent = pdfContent.Replace("[ReportHead]", "MINIMUM RE-ORDER LEVEL REPORT FOR " & Session("CounterName"))
                 ElseIf min = 0 And max = 1 Then
 
-                    PdfContent = PdfContent.Replace("[ReportHead]", "MAXIMUM RE-ORDER LEVEL REPORT FOR " & Session("CounterName"))
+                    pdfContent = pdfContent.Replace("[ReportHead]", "MAXIMUM RE-ORDER LEVEL REPORT FOR " & Session("CounterName"))
                 End If
 
 
@@ -376,7 +376,7 @@ Public Class PharmacyStore_PharmacyStorePrint
 
                 ' The serial number is not reset for each category, so numbering runs on across
                 ' the whole report.
-                Dim q As Integer = 0
+                Dim sln As Integer = 0
 
                 For Each drowcat As DataRow In dtcategory.Rows
 
@@ -392,7 +392,7 @@ Public Class PharmacyStore_PharmacyStorePrint
                     stbl.AppendLine("      </tr>")
 
                     For Each drow1 As DataRow In foundRows
-                        q = q + 1
+                        sln = sln + 1
 
                         stbl.AppendLine("<tr style='" & itemTable.ItemRowStyle & "' >")
                         For Each col In itemTable.Fields
@@ -402,7 +402,7 @@ Public Class PharmacyStore_PharmacyStorePrint
 
                                     Case "Sl#"
 
-                                        stbl.AppendLine("<td style='" & col.ItemStyle & itemTable.ItemDefaultCellStyle & "'>" & q & "</td>")
+                                        stbl.AppendLine("<td style='" & col.ItemStyle & itemTable.ItemDefaultCellStyle & "'>" & sln & "</td>")
                                     Case "Medicine"
 
                                         stbl.AppendLine("<td style='" & col.ItemStyle & itemTable.ItemDefaultCellStyle & "'>" & drow1("ITC_DESC") & "</td>")
