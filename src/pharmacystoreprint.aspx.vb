@@ -500,7 +500,7 @@ Public Class PharmacyStore_PharmacyStorePrint
         Dim stbl As New StringBuilder
         Dim genFunc As New GenFunction
         Dim DLNo As String = ""
-        Dim remPat As String = ""
+        Dim outletDLNo As String = ""
         Dim dec As Integer = 0
         Dim decSg As Integer = 0
         Dim qtyDec As Integer = 0
@@ -547,10 +547,10 @@ Public Class PharmacyStore_PharmacyStorePrint
                 If Not IsDBNull(dtTinNo) Then
                     DLNo = DLNo & "  TinNo :" & dtTinNo
                 End If
-                dtClinicNameDet = objpharmacystoreBll.GetPHCDrivingLiscence(outletCode)
+                dtClinicNameDet = objpharmacystoreBll.GetPHCDrugLicenseNo(outletCode)
 
                 If Not IsNothing(dtClinicNameDet) And dtClinicNameDet.Rows.Count > 0 Then
-                    remPat = " DL.No :" + If(IsDBNull(dtClinicNameDet.Rows(0)("PHC_DLNO1")), "", dtClinicNameDet.Rows(0)("PHC_DLNO1")) & IIf(IsDBNull(dtClinicNameDet.Rows(0)("PHC_DLNO2")), "", "," & dtClinicNameDet.Rows(0)("PHC_DLNO2")) & IIf(IsDBNull(dtClinicNameDet.Rows(0)("PHC_DLNO3")), "", "," & dtClinicNameDet.Rows(0)("PHC_DLNO3")) & IIf(IsDBNull(dtClinicNameDet.Rows(0)("PHC_DLNO4")), "", "," & dtClinicNameDet.Rows(0)("PHC_DLNO4")) & " "
+                    outletDLNo = " DL.No :" + If(IsDBNull(dtClinicNameDet.Rows(0)("PHC_DLNO1")), "", dtClinicNameDet.Rows(0)("PHC_DLNO1")) & IIf(IsDBNull(dtClinicNameDet.Rows(0)("PHC_DLNO2")), "", "," & dtClinicNameDet.Rows(0)("PHC_DLNO2")) & IIf(IsDBNull(dtClinicNameDet.Rows(0)("PHC_DLNO3")), "", "," & dtClinicNameDet.Rows(0)("PHC_DLNO3")) & IIf(IsDBNull(dtClinicNameDet.Rows(0)("PHC_DLNO4")), "", "," & dtClinicNameDet.Rows(0)("PHC_DLNO4")) & " "
 
                 End If
                 Dim dtPhTinNo = objpharmacystoreBll.GetPHCTinNumber(outletCode)
@@ -558,10 +558,10 @@ Public Class PharmacyStore_PharmacyStorePrint
                 ' the outlet has none.
                 If Not IsNothing(dtPhTinNo) And Not IsDBNull(dtPhTinNo) Then
 
-                    remPat = remPat & "  TinNo :" & dtPhTinNo
+                    outletDLNo = outletDLNo & "  TinNo :" & dtPhTinNo
 
                 ElseIf Not IsDBNull(dtTinNo) Then
-                    remPat = remPat & "  TinNo :" & dtTinNo
+                    outletDLNo = outletDLNo & "  TinNo :" & dtTinNo
 
                 End If
                 stbl.AppendLine("<td  colspan='3' style='text-align:left'> : " & Session("CounterName") & "</td>")
@@ -583,7 +583,7 @@ Public Class PharmacyStore_PharmacyStorePrint
 
                 stbl.AppendLine("<tr>")
                 stbl.AppendLine("<td colspan='2'> </td>")
-                stbl.AppendLine("<td  colspan='6' style='text-align:left'> " & remPat & "</td>")
+                stbl.AppendLine("<td  colspan='6' style='text-align:left'> " & outletDLNo & "</td>")
                 stbl.AppendLine("</tr>")
 
                 If details.Rows.Count > 0 And Not IsNothing(details) Then

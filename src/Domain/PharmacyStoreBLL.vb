@@ -36,7 +36,7 @@ Namespace Cylaza.Mediware.CAS.Domain
             Return GetValue("SELECT HOC_TINNO FROM HOSPITAL")
         End Function
 
-        Public Function GetPHCDrivingLiscence(ByVal outletCode As String) As DataTable
+        Public Function GetPHCDrugLicenseNo(ByVal outletCode As String) As DataTable
             Return GetDataTable("SELECT PHC_DLNO1, PHC_DLNO2, PHC_DLNO3, PHC_DLNO4 FROM PHARMACYOUTLET WHERE PHC_CODE = @p0", outletCode)
         End Function
 
